@@ -65,6 +65,7 @@ Partial Class Form1
         '
         'dgvResultados
         '
+        Me.dgvResultados.AllowUserToAddRows = False
         Me.dgvResultados.AllowUserToDeleteRows = False
         Me.dgvResultados.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.AllCells
         Me.dgvResultados.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
