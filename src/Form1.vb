@@ -30,8 +30,8 @@ Public Class Form1
         Dim connString As String = builder.ConnectionString
 
         ' Duration is computed only for event 6, as minutes from the latest event 1 of the same
-        ' order. DATEDIFF counts minute boundaries: 12:05:50 to 12:23:10 gives 18. LEFT JOINs keep
-        ' every history row even without a product, employee, post, centre or document.
+        ' order at or before it. DATEDIFF counts minute boundaries: 12:05:50 to 12:23:10 gives 18.
+        ' LEFT JOINs keep every history row even without a product, employee, post, centre or document.
         Dim query As String = "
        SELECT 
            hm.datahora as 'Data e Hora',
@@ -63,6 +63,7 @@ Public Class Form1
                         FROM historico_mesas hm2 
                         WHERE hm2.pedido = hm.pedido 
                           AND hm2.evento = 1 -- Evento de pedido do produto
+                          AND hm2.datahora <= hm.datahora
                         ORDER BY hm2.datahora DESC), 
                        hm.datahora
                    )

@@ -93,7 +93,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub Duration_CountsMinuteBoundariesFromTheLatestEvent1OfTheOrder()
+    Public Sub Duration_CountsMinuteBoundariesFromTheLatestEvent1OfTheOrderBeforeIt()
         Abrir()
         Passo(Sub() form.btnCarregar.PerformClick())
         Dim duracoes = Linhas().ToDictionary(Function(r) r.Cells("Data e Hora").Value, Function(r) r.Cells("Duração (minutos)").Value)
@@ -101,6 +101,10 @@ Public Class FormTests
         Assert.Equal(18, duracoes(Dia.Add(New TimeSpan(12, 23, 10))))
         Assert.Equal(29, duracoes(Dia.Add(New TimeSpan(12, 40, 0))))
         Assert.Equal(2, duracoes.Values.Where(Function(v) v IsNot DBNull.Value).Count())
+        ' Order 901 asks for another product after its event 6, which still counts from 19:32.
+        form.DateTimePicker1.Value = New Date(2026, 12, 10)
+        Passo(Sub() form.btnCarregar.PerformClick())
+        Assert.Equal({"", "", "4", ""}, Valores("Duração (minutos)"))
     End Sub
 
     <Fact>
